@@ -44,7 +44,7 @@ Public Class frmMain
             If bm IsNot Nothing Then
 
                 d = txOutputFolder.Text
-                If Not d.EndsWith("\") Then d = d & "\"
+                If Not d.EndsWith(IO.Path.DirectorySeparatorChar) Then d = d & IO.Path.DirectorySeparatorChar
                 b = IO.Path.GetFileNameWithoutExtension(f)
                 ' "chart_1" becomes "chart".
                 If b.EndsWith("_1") Then b = b.Substring(0, Len(b) - 2)
