@@ -3,6 +3,7 @@
 ''' </summary>
 Public Class FormTests
     Implements IDisposable
+
     Private ReadOnly srcDir As String = NewFolder()
     Private ReadOnly outDir As String = NewFolder()
     Private ReadOnly form As New frmMain()
@@ -39,10 +40,10 @@ Public Class FormTests
 
         Using bm As New Bitmap(Path.Combine(outDir, "harbour Harbour, North.png"))
             Assert.Equal(New Size(3, 2), bm.Size)
-            Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), bm.GetPixel(0, 0).ToArgb())
-            Assert.Equal(Color.FromArgb(0, 255, 0).ToArgb(), bm.GetPixel(1, 0).ToArgb())
-            Assert.Equal(Color.FromArgb(0, 0, 255).ToArgb(), bm.GetPixel(2, 0).ToArgb())
-            Assert.Equal(Color.FromArgb(0, 0, 255).ToArgb(), bm.GetPixel(0, 1).ToArgb())
+            Assert.Equal(Color.Red.ToArgb(), bm.GetPixel(0, 0).ToArgb())
+            Assert.Equal(Color.Lime.ToArgb(), bm.GetPixel(1, 0).ToArgb())
+            Assert.Equal(Color.Blue.ToArgb(), bm.GetPixel(2, 0).ToArgb())
+            Assert.Equal(Color.Blue.ToArgb(), bm.GetPixel(0, 1).ToArgb())
         End Using
         Assert.True(File.Exists(Path.Combine(outDir, "coast Coast.png")))
         Assert.Equal(2, Directory.GetFiles(outDir).Length)
