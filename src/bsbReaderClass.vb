@@ -149,7 +149,7 @@ Public Class bsbReaderClass
                 For i = 0 To (bsbWidth - 1)
                     dd = i * 2
                     rd(1) = ((pRed(row(i)) And &HF8) Or (pGreen(row(i)) >> 5))
-                    rd(0) = ((pGreen(row(i)) << 5) Or (pBlue(row(i)) >> 3))
+                    rd(0) = (((pGreen(row(i)) << 3) And &HE0) Or (pBlue(row(i)) >> 3))
                     bmpRow(dd + 0) = rd(0)
                     bmpRow(dd + 1) = rd(1)
                 Next

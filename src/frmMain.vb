@@ -5,11 +5,18 @@ Imports System.Text
 Public Class frmMain
 
     Private abort As Boolean = False
+    Private running As Boolean = False
     Private msgText As StringBuilder = New StringBuilder()
     Private bsb As bsbReaderClass
     Private Const crlf As String = vbCrLf
  
     Private Sub cmdGo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGo.Click
+
+        ' A Go click that DoEvents pumps while a run is going is ignored.
+        If running Then Exit Sub
+        running = True
+        ' An Escape pressed while no run was going does not abort this one.
+        abort = False
 
         ProgressBar1.Minimum = 0
         ProgressBar1.Maximum = 100
@@ -29,7 +36,14 @@ Public Class frmMain
             s = IO.SearchOption.TopDirectoryOnly
         End If
 
-        fLst = System.IO.Directory.GetFiles(txInputFolder.Text, "*.kap", s)
+        Try
+            fLst = System.IO.Directory.GetFiles(txInputFolder.Text, "*.kap", s)
+        Catch ex As Exception
+            addMsg(ex.Message)
+            ProgressBar1.Visible = False
+            running = False
+            Exit Sub
+        End Try
 
         ' With no matching files UBound is -1, the loop is skipped and zero files are reported.
         For k = 0 To UBound(fLst)
@@ -71,6 +85,8 @@ Public Class frmMain
                                 bm.Save(d, System.Drawing.Imaging.ImageFormat.Jpeg)
                             Case ".tif", ".tiff"
                                 bm.Save(d, System.Drawing.Imaging.ImageFormat.Tiff)
+                            Case Else
+                                Throw New NotSupportedException("Unsupported file format.")
                         End Select
                         addMsg("ok: " & f)
                     Catch ex As Exception
@@ -100,6 +116,7 @@ exitLoop:
         End If
         Cursor = Cursors.Default
         ProgressBar1.Visible = False
+        running = False
     End Sub
 
     ''' <summary>

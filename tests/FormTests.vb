@@ -52,6 +52,11 @@ Public Class FormTests
         Assert.Contains("nosize.kap was ignored.", Log())
         Assert.Contains("deep.kap: Unsupported bit depth (IFM=).", Log())
         Assert.Contains("Done. 4 files processed.", Log())
+
+        ' A source folder that does not exist is reported, not thrown.
+        form.Controls("txInputFolder").Text = Path.Combine(srcDir, "missing")
+        CType(form.Controls("cmdGo"), Button).PerformClick()
+        Assert.Contains("missing", Log())
     End Sub
 
     <Fact>
@@ -82,13 +87,19 @@ Public Class FormTests
             WriteKap(Path.Combine(srcDir, name & ".kap"), "BSB/NA=" & name & ",RA=1,1" & vbCrLf & Palette, 4, {&H8})
         Next
         Dim go = CType(form.Controls("cmdGo"), Button)
+        Dim escape As Action = Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(go, {New KeyEventArgs(Keys.Escape)})
         ' Handled at the run's first message pump, as a key press on the focused Go button would be.
-        form.BeginInvoke(New Action(Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(go, {New KeyEventArgs(Keys.Escape)})))
+        form.BeginInvoke(escape)
 
         go.PerformClick()
 
         Assert.Contains("Process aborted after 1 of 3 files.", Log())
         Assert.Single(Directory.GetFiles(outDir))
+
+        ' Escape while no run is going leaves the next run whole.
+        escape()
+        go.PerformClick()
+        Assert.Contains("Done. 3 files processed.", Log())
     End Sub
 
     <Fact>
