@@ -8,7 +8,7 @@ Public Class bsbReaderClass
     Public bsbUnits As String
     Public bsbName As String
     Public readMsg As String
-    Private Const crlf = Chr(13) & Chr(10)
+    Private Const crlf = vbCrLf
 
     Private pRed(256) As Byte
     Private pGreen(256) As Byte
