@@ -207,7 +207,7 @@ Public Class bsbReaderClass
             Return
         End If
         dwOffset = dwOffset + 1
-        bv = CByte(fBytes(dwOffset))
+        bv = fBytes(dwOffset)
         While (bv <> 0)
             If (dwOffset >= UBound(fBytes)) Then
                 readMsg = readMsg & fName & ": EOF error in row " & l & crlf
@@ -242,7 +242,7 @@ Public Class bsbReaderClass
                 Return
             End If
             dwOffset = dwOffset + 1
-            bv = CByte(fBytes(dwOffset))
+            bv = fBytes(dwOffset)
         End While
 
         If (xi < (bsbWidth - 1)) Then

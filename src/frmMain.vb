@@ -112,7 +112,7 @@ exitLoop:
             abort = False
             addMsg("Process aborted after " & Format(k + 1, "#,0") & " of " & Format(UBound(fLst) + 1, "#,0") & " files.")
         Else
-            addMsg("Done. " & CStr(UBound(fLst) + 1) & " files processed.")
+            addMsg("Done. " & (UBound(fLst) + 1) & " files processed.")
         End If
         Cursor = Cursors.Default
         ProgressBar1.Visible = False
