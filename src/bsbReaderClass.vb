@@ -30,13 +30,12 @@ Public Class bsbReaderClass
         If (hEnd > 0) Then
             fullHeader = Mid(fullHeader, 1, hEnd - 1)
         End If
-        Dim i, c As Integer
+        Dim i As Integer
         nColors = 0
         Dim m As System.Text.RegularExpressions.Match
         Dim mc As System.Text.RegularExpressions.MatchCollection
         mc = System.Text.RegularExpressions.Regex.Matches(fullHeader, "rgb\/ *(\d+), *(\d+), *(\d+), *(\d+)", Text.RegularExpressions.RegexOptions.IgnoreCase)
         For Each m In mc
-            c = c + 1
             i = CInt(m.Groups(1).Value)
             If ((i > 0) And (i <= UBound(pRed))) Then
                 pRed(i) = CByte(m.Groups(2).Value)
@@ -102,7 +101,6 @@ Public Class bsbReaderClass
     Public Function readBSB(ByVal fName As String) As System.Drawing.Bitmap
         Dim i, j As Integer
         Dim dd As Integer
-        Dim rd As Byte() = New Byte(1) {}
         Dim b As System.Drawing.Bitmap
         readMsg = ""
 
@@ -148,10 +146,8 @@ Public Class bsbReaderClass
                 getRow(j, bsbWidth, bsbBPP, row, fName)
                 For i = 0 To (bsbWidth - 1)
                     dd = i * 2
-                    rd(1) = ((pRed(row(i)) And &HF8) Or (pGreen(row(i)) >> 5))
-                    rd(0) = (((pGreen(row(i)) << 3) And &HE0) Or (pBlue(row(i)) >> 3))
-                    bmpRow(dd + 0) = rd(0)
-                    bmpRow(dd + 1) = rd(1)
+                    bmpRow(dd + 1) = ((pRed(row(i)) And &HF8) Or (pGreen(row(i)) >> 5))
+                    bmpRow(dd + 0) = (((pGreen(row(i)) << 3) And &HE0) Or (pBlue(row(i)) >> 3))
                 Next
                 System.Runtime.InteropServices.Marshal.Copy(bmpRow, 0, ptr, bsbWidth * 2)
                 ptr = ptr.ToInt64 + Math.Abs(bd.Stride)
